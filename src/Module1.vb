@@ -454,7 +454,6 @@ Module Module1
                                 d1 = DistRaw2nd
                                 counttounit()
                                 DistM2nd = d1
-                                s1 = d1.ToString
                                 FailSafeHold2nd = 0
                                 If RecData(2) = 1 Then
                                     s2 = s1
@@ -500,7 +499,6 @@ Module Module1
                             DistM = d1
 
 
-                            s1 = d1.ToString
                             FailSafeHold = 0
 
                             If RecData(2) = 1 Then
@@ -524,7 +522,6 @@ Module Module1
                             counttounit()
                             DistM2nd = d1
 
-                            s1 = d1.ToString
                             FailSafeHold2nd = 0
                             If RecData(2) = 1 Then
                                 s2 = s1
