@@ -1616,7 +1616,7 @@ Module Module1
             End If
 
 
-            f3 = f3 - (f6 * fd / f5)
+            f3 = f3 - (f6 * (f5 - fd) / f5)
 
 
             f5 = fd
@@ -1637,7 +1637,7 @@ Module Module1
             f2 = f4 + (f2 - f4) * fd / f6
             f8 = f5 + (f3 - f5) * fd / f6
             f7 = (f2 * f8 + f4 * f5) / 2
-            SRT = f7 * f6
+            SRT = f7 * fd
         Else
 
             ' Above the transition height the volume is the mean of the top and bottom areas times
