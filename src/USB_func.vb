@@ -15,7 +15,6 @@ Namespace HID_Test_Application
         Public CommData(255) As Byte
         Private WritePoint As Int32
         Private Link As FileStream
-        Private Reader As Thread
 
         ''' <summary>
         ''' Opens DevicePath, or when it is empty the hidraw node of the meter, and starts reading.
@@ -30,7 +29,7 @@ Namespace HID_Test_Application
                 Link = Nothing
                 Return 0
             End Try
-            Reader = New Thread(AddressOf ReadLoop)
+            Dim Reader As New Thread(AddressOf ReadLoop)
             Reader.IsBackground = True
             Reader.Start()
             Return 1
