@@ -1179,6 +1179,7 @@ Module Module1
             SendDataHex2 = j(0) - (SendDataHex1 * 256)
             SendDataHex3 = j(1) \ 256
             SendDataHex4 = j(1) - (SendDataHex3 * 256)
+            If SendDataHex1 > 255 Or SendDataHex2 > 255 Or SendDataHex3 > 255 Or SendDataHex4 > 255 Then Exit Sub
             UsbMWriteData(4, Slot, SendDataHex1, SendDataHex2, SendDataHex3, SendDataHex4, 170)
 
         End If
@@ -1257,25 +1258,25 @@ Module Module1
     End Sub
 
     ''' <summary>
-    ''' Rounds KC to fewer decimals as its magnitude grows: whole numbers above 1000 and three
+    ''' Rounds KC to fewer decimals as its magnitude grows: whole numbers from 1000 up and three
     ''' decimals below.
     ''' </summary>
     Public Sub KC_Display()
         Dim r As String = "0"
-        If KC > 1000 Then
+        If KC >= 1000 Then
             r = Format(KC, "######")
         End If
-        If KC < 1000 And KC > 100 Then
+        If KC < 1000 And KC >= 100 Then
             r = Format(KC, "###.000")
         End If
 
 
-        If KC < 100 And KC > 10 Then
+        If KC < 100 And KC >= 10 Then
             r = Format(KC, "##.000")
         End If
 
 
-        If KC < 10 And KC > 1 Then
+        If KC < 10 And KC >= 1 Then
             r = Format(KC, "##.000")
         End If
         If KC < 1 Then
@@ -1290,19 +1291,19 @@ Module Module1
     Public Function KC_Display(ByVal dd As Double) As String
         Dim sk As String = "0"
         Dim sb As Boolean
-        sb = Not (dd > 1000)
+        sb = Not (dd >= 1000)
         If sb = False Then
             sk = Format(dd, "######")
         End If
-        sb = Not (dd < 1000) Or Not (dd > 100)
+        sb = Not (dd < 1000) Or Not (dd >= 100)
         If sb = False Then
             sk = Format(dd, "###.000")
         End If
-        sb = Not (dd < 100) Or Not (dd > 10)
+        sb = Not (dd < 100) Or Not (dd >= 10)
         If sb = False Then
             sk = Format(dd, "##.000")
         End If
-        sb = Not (dd < 10) Or Not (dd > 1)
+        sb = Not (dd < 10) Or Not (dd >= 1)
         If sb = False Then
             sk = Format(dd, "##.000")
         End If
@@ -1322,7 +1323,7 @@ Module Module1
     Public Function DecimalPoint(ByVal DPV As Double) As String
         Dim DP As String = "0"
         Dim st As Boolean
-        st = Not (DPV > 10000)
+        st = Not (DPV >= 10000)
         If st = False Then
             DP = Format(DPV, "#####")
         End If
@@ -1581,7 +1582,7 @@ Module Module1
 
             f3 = f3 * fd / f4
             f4 = fd
-            SCTWHB = Int(PI * f4 * (3 * f3 * f3 + f4 * f4)) / 6
+            SCTWHB = PI * f4 * (3 * f3 * f3 + f4 * f4) / 6
         Else
 
             ' At or above the bottom height the volume is the full bottom part plus a cylinder.
@@ -1691,11 +1692,11 @@ l9010:
         f8 = f6 * f6 * Math.Acos(f7 / f6) - f7 * Math.Sqrt(f6 * f6 - f7 * f7)
         GoTo l9012
 l9011:
-        f7 = 2 * f6 - fd
+        f7 = fd - f6
         f8 = f6 * f6 * Math.Acos(f7 / f6) - f7 * Math.Sqrt(f6 * f6 - f7 * f7)
-        ' Half full gives half the circle area, and full gives πr². With r = 2 and length 10, a
-        ' full tank gives 125.66.
-        f8 = f8 + ((PI / 2) * f6 * f6)
+        ' The circle less the empty segment above the level. Half full gives half the circle area,
+        ' and full gives πr². With r = 2 and length 10, a full tank gives 125.66.
+        f8 = PI * f6 * f6 - f8
 l9012:
         f8 = f8 * f3
         HCT = 2 * HCT + f8

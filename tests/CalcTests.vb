@@ -13,11 +13,12 @@ Public Class CalcTests
     Public Sub VolumesBelowAndAboveTheirTransition()
         Tank(4, 1)
         Assert.Equal(31.94, SCTWHB(3), 2)
-        Assert.Equal(5 / 6, SCTWHB(0.5), 6)
+        Assert.Equal(0.8508, SCTWHB(0.5), 4)
         Tank(10, 4, 1)
         Assert.Equal(136.14, HCT(4), 2)
         Assert.Equal(136.14, HCT(5), 2)
         Assert.Equal(27.185, HCT(1), 3)
+        Assert.Equal(108.95, HCT(3), 2)
         Tank(4)
         Assert.Equal(16.755, ST(2), 3)
     End Sub
@@ -96,7 +97,7 @@ Public Class CalcTests
     Public Sub NumberRanges()
         Assert.Equal({"12346", "1234.6", "123.46", "12.346", "1.235", "0.500"},
                      {DecimalPoint(12345.6), DecimalPoint(1234.56), DecimalPoint(123.456), DecimalPoint(12.3456), DecimalPoint(1.2345), DecimalPoint(0.5)})
-        Assert.Equal({"1235", "123.457", "12.346", "1.235", "0.500", "0"},
+        Assert.Equal({"1235", "123.457", "12.346", "1.235", "0.500", "1000"},
                      {KC_Display(1234.56), KC_Display(123.4567), KC_Display(12.3456), KC_Display(1.2345), KC_Display(0.5), KC_Display(1000)})
         KC = 1234.56
         KC_Display()
@@ -104,6 +105,9 @@ Public Class CalcTests
         KC = 12.3456
         KC_Display()
         Assert.Equal(12.346, KC, 6)
+        KC = 1000
+        KC_Display()
+        Assert.Equal(1000, KC, 6)
         d1 = -1
         d2 = 300
         CheckNum()
