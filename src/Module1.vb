@@ -992,27 +992,22 @@ Module Module1
     ''' </summary>
     Public Function feettounits(ByVal dd As Double) As String
         Dim ss As String = "0"
-        Dim sf As Boolean
-        sf = RecData(0) <> 1
-        If sf = False Then
+        If RecData(0) = 1 Then
             ss = Format(dd, "0.00")
         End If
 
 
-        sf = RecData(0) <> 2
-        If sf = False Then
+        If RecData(0) = 2 Then
             dd = dd * 12
 
             ss = Format(dd, "0.0")
         End If
-        sf = RecData(0) <> 3
-        If sf = False Then
+        If RecData(0) = 3 Then
             dd = dd * 0.3048
 
             ss = Format(dd, "0.000")
         End If
-        sf = RecData(0) <> 4
-        If sf = False Then
+        If RecData(0) = 4 Then
             dd = dd * 304.8
 
             ss = Format(dd, "0")
@@ -1024,32 +1019,26 @@ Module Module1
     ''' </summary>
     Public Function DecimalPlace(ByVal x As Integer, ByVal d As Double) As String
         Dim st As String = "0"
-        Dim sf As Boolean
-        sf = d >= 0
-        If sf = False Then
+        If d < 0 Then
             d = d * -1
         End If
 
-        sf = RecData(0) <> 1
-        If sf = False Then
+        If RecData(0) = 1 Then
             st = Format(d, "0.00")
             DataParm(x) = d
         End If
 
-        sf = RecData(0) <> 2
-        If sf = False Then
+        If RecData(0) = 2 Then
             st = Format(d, "0.0")
             DataParm(x) = d / 12
 
         End If
-        sf = RecData(0) <> 3
-        If sf = False Then
+        If RecData(0) = 3 Then
             st = Format(d, "0.000")
             DataParm(x) = d / 0.3048
 
         End If
-        sf = RecData(0) <> 4
-        If sf = False Then
+        If RecData(0) = 4 Then
             st = Format(d, "0")
             DataParm(x) = d / 304.8
 
@@ -1290,25 +1279,19 @@ Module Module1
 
     Public Function KC_Display(ByVal dd As Double) As String
         Dim sk As String = "0"
-        Dim sb As Boolean
-        sb = Not (dd >= 1000)
-        If sb = False Then
+        If dd >= 1000 Then
             sk = Format(dd, "######")
         End If
-        sb = Not (dd < 1000) Or Not (dd >= 100)
-        If sb = False Then
+        If dd < 1000 And dd >= 100 Then
             sk = Format(dd, "###.000")
         End If
-        sb = Not (dd < 100) Or Not (dd >= 10)
-        If sb = False Then
+        If dd < 100 And dd >= 10 Then
             sk = Format(dd, "##.000")
         End If
-        sb = Not (dd < 10) Or Not (dd >= 1)
-        If sb = False Then
+        If dd < 10 And dd >= 1 Then
             sk = Format(dd, "##.000")
         End If
-        sb = Not (dd < 1)
-        If sb = False Then
+        If dd < 1 Then
             sk = Format(dd, "0.000")
 
         End If
@@ -1322,32 +1305,25 @@ Module Module1
     ''' </summary>
     Public Function DecimalPoint(ByVal DPV As Double) As String
         Dim DP As String = "0"
-        Dim st As Boolean
-        st = Not (DPV >= 10000)
-        If st = False Then
+        If DPV >= 10000 Then
             DP = Format(DPV, "#####")
         End If
-        st = Not (DPV < 10000) Or Not (DPV >= 1000)
-        If st = False Then
+        If DPV < 10000 And DPV >= 1000 Then
             DP = Format(DPV, "####.0")
         End If
 
-        st = Not (DPV < 1000) Or Not (DPV >= 100)
-        If st = False Then
+        If DPV < 1000 And DPV >= 100 Then
             DP = Format(DPV, "###.00")
         End If
-        st = Not (DPV < 100) Or Not (DPV >= 10)
-        If st = False Then
+        If DPV < 100 And DPV >= 10 Then
             DP = Format(DPV, "##.000")
         End If
 
-        st = Not (DPV < 10) Or Not (DPV >= 1)
-        If st = False Then
+        If DPV < 10 And DPV >= 1 Then
             DP = Format(DPV, "##.000")
         End If
 
-        st = Not (DPV < 1)
-        If st = False Then
+        If DPV < 1 Then
             DP = Format(DPV, "0.000")
 
         End If
