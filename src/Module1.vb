@@ -457,10 +457,10 @@ Module Module1
                                 FailSafeHold2nd = 0
                                 If RecData(2) = 1 Then
                                     s2 = s1
-                                    ' RecData(19) is the zero distance in feet. Times 900 counts
+                                    ' RecData(19) is the zero distance in feet. Times CPF counts
                                     ' per foot plus one gives the raw count that marks fail safe,
                                     ' e.g. 10 ft gives 9001.
-                                    If DistRaw2nd = Int(RecData(19)) * 900 + 1 Then
+                                    If DistRaw2nd = Int(RecData(19)) * CPF + 1 Then
                                         FailSafeHold2nd = 1
                                     End If
                                 Else
@@ -504,7 +504,7 @@ Module Module1
                             If RecData(2) = 1 Then
                                 s2 = s1
 
-                                If DistRaw = Int(RecData(19)) * 900 + 1 Then FailSafeHold = 1
+                                If DistRaw = Int(RecData(19)) * CPF + 1 Then FailSafeHold = 1
                             Else
                                 If DistRaw = 1 Then FailSafeHold = 1
                                 s2 = DecimalPlace(10, feettounits(RecData(19)) - s1)
@@ -526,7 +526,7 @@ Module Module1
                             If RecData(2) = 1 Then
                                 s2 = s1
 
-                                If DistRaw2nd = Int(RecData(19)) * 900 + 1 Then FailSafeHold2nd = 1
+                                If DistRaw2nd = Int(RecData(19)) * CPF + 1 Then FailSafeHold2nd = 1
                             Else
                                 If DistRaw2nd = 1 Then FailSafeHold2nd = 1
                                 s2 = DecimalPlace(10, feettounits(RecData(19)) - s1)
